@@ -107,7 +107,7 @@ Partial Public Class POUpdtPUR
         End If
 
         If Not IsDBNull(adsSrc.Rows(0).Item("measunit")) Then
-            measunit.Text = Val(adsSrc.Rows(0).Item("measunit"))
+            measunit.Text = Trim(adsSrc.Rows(0).Item("measunit"))
         End If
 
         If Not IsDBNull(adsSrc.Rows(0).Item("pkngunit")) Then
@@ -574,7 +574,7 @@ Partial Public Class POUpdtPUR
         ActiForm()
     End Sub
 
-    Private Sub cmdViewUnInvoiced_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdViewUnInvoiced_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFind.Click
         TabControl1.SelectedTab = TabPage1
         ' The flag is cleared before the dialog opens, so a selection left over from an earlier
         ' lookup is not taken as this one.

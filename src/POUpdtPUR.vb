@@ -107,7 +107,7 @@ Partial Public Class POUpdtPUR
     '   Parameter       : sender 
     '                   : e 
     ' *************************************************************************
-    Private Sub OEUpdtSLS_Load(sender As Object, e As EventArgs)
+    Private Sub OEUpdtSLS_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim sExecutable As String
         Dim sAppLastWrite As String = ""
         sExecutable = Me.GetType().Assembly.GetName().Name
@@ -203,6 +203,24 @@ Partial Public Class POUpdtPUR
         RefrForm()
 
         ActiForm()
+    End Sub
+    Private Sub RefrParty()
+        ' Runs in every mode and also with an empty account code. A null name or phone leaves the
+        ' earlier text in place.
+        mQuery = "Select * from glaccts" & sYearTag & " where brancode=" & Val(brancode.Text) & " and acctcode='" & EscapeSqlText(corrcode.Text) & "' "
+        Dim dbAcct As DataTable = DBFunctions.getdata(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
+        If dbAcct.Rows.Count >= 1 Then
+            If IsDBNull(dbAcct.Rows(0)("acctdesc")) Then
+
+            Else
+                prtyname.Text = dbAcct.Rows(0)("acctdesc")
+            End If
+            If IsDBNull(dbAcct.Rows(0)("telno")) Then
+
+            Else
+                telno.Text = dbAcct.Rows(0)("telno")
+            End If
+        End If
     End Sub
     Private Sub RefrForm()
 
@@ -320,22 +338,7 @@ Partial Public Class POUpdtPUR
             End If
 
         End If
-        ' Runs in every mode and also with an empty account code. A null name or phone leaves the
-        ' earlier text in place.
-        mQuery = "Select * from glaccts" & sYearTag & " where brancode=" & Val(brancode.Text) & " and acctcode='" & EscapeSqlText(corrcode.Text) & "' "
-        Dim dbAcct As DataTable = DBFunctions.getdata(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
-        If dbAcct.Rows.Count >= 1 Then
-            If IsDBNull(dbAcct.Rows(0)("acctdesc")) Then
-
-            Else
-                prtyname.Text = dbAcct.Rows(0)("acctdesc")
-            End If
-            If IsDBNull(dbAcct.Rows(0)("telno")) Then
-
-            Else
-                telno.Text = dbAcct.Rows(0)("telno")
-            End If
-        End If
+        RefrParty()
         isConsumed.Visible = False
 
         ' Counts active batch transactions for any item and batch pair on this voucher's active
