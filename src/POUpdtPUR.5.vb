@@ -204,7 +204,7 @@ Partial Public Class POUpdtPUR
                     ' This exit comes before the recalculation and before RefrTotal, so the
                     ' line and the totals keep their earlier values.
                     If Val(DataGridView1.CurrentRow.Cells("rate").Value) < 0 Then
-                        mErrMessage = "Negative Rate is not allowed!"
+                        txtMessage.Text = "Negative Rate is not allowed!"
                         .CurrentCell.Selected = True
                         Beep()
                         Exit Sub

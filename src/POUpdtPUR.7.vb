@@ -13,6 +13,9 @@ Partial Public Class POUpdtPUR
                                   "qty", "rate", "amount", "discpct", "discamnt", "staxpct", "staxamnt", "netamnt", "porno", "itemremarks"}
         Dim sHeads() As String = {"S.No", "Item Code", "", "Description", "Pack Size", "P/O Qty", "Pkng Unit", "Cartons", "Unit", "Pieces",
                                   "Quantity", "Rate", "Amount", "Disc %", "Discount", "Tax %", "Tax", "Net Amount", "P/O No", "Remarks"}
+        ' Lines come in through Add-Row, so the grid adds none of its own and Save's no-lines
+        ' check counts real lines.
+        DataGridView1.AllowUserToAddRows = False
         DataGridView1.Columns.Clear()
         For I As Integer = 0 To sNames.Length - 1
             Dim gCol As DataGridViewColumn = New DataGridViewTextBoxColumn()

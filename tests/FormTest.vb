@@ -62,11 +62,11 @@ Public MustInherit Class FormTest
             ElseIf TypeOf fOpen Is HelpList AndAlso fOpen.Visible Then
                 Dim hList As HelpList = fOpen
                 Dim sCode As String = Answers.Dequeue()
+                Seen.Add(hList.Text & ": " & hList.GridList.Rows.Count)
                 hList.txtFilter.Text = sCode
                 For Each gRow As DataGridViewRow In hList.GridList.Rows
                     If gRow.Cells(0).Value.ToString() = sCode Then hList.GridList.CurrentCell = gRow.Cells(0)
                 Next
-                Seen.Add(hList.Text & ": " & hList.GridList.Rows.Count)
                 GetType(HelpList).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(hList, New Object() {New Message(), If(sCode = "", Keys.Escape, Keys.Enter)})
             End If
         Next

@@ -31,7 +31,7 @@ Public Class OpenViewTests
         Assert.Equal("021-5550101", Frm.telno.Text)
         Assert.Equal("Main Store", Frm.locadesc.Text)
         Assert.Equal("MS", Frm.locaprefix.Text)
-        Assert.Equal(3, Frm.DataGridView1.Rows.Count)
+        Assert.Equal(2, Frm.DataGridView1.Rows.Count)
         Assert.Equal("Ball Pen Blue", Frm.DataGridView1.Rows(0).Cells("itemdesc").Value)
         Assert.Equal(539.5, Cell(0, "netamnt"))
         Assert.Equal(275, Cell(1, "rate"))
