@@ -9,7 +9,7 @@ Public Class HelpList
 
     Friend WithEvents txtFilter As New TextBox With {.Dock = DockStyle.Top}
     Friend WithEvents GridList As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False,
-        .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells}
+        .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
     Protected mQuery As String
     Protected mValues() As Object
     Private mCurrent As String
@@ -27,6 +27,7 @@ Public Class HelpList
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         GridList.DataSource = getdata(dsnCompType, dsnCompStr, mQuery, mValues).DefaultView
+        GridList.AutoResizeColumns()
         ' The row of the current code, when there is one, starts selected.
         For Each mRow As DataGridViewRow In GridList.Rows
             If mRow.Cells(0).Value.ToString() = mCurrent Then GridList.CurrentCell = mRow.Cells(0)
