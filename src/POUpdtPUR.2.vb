@@ -155,7 +155,9 @@ Partial Public Class POUpdtPUR
             If cmbAns = MsgBoxResult.Yes Then
                 misErrors = vbEmpty : mErrMessage = ""
                 ' The five updates run in order and each runs only if the previous one returned no
-                ' message; the first failure skips the rest. sYearTag picks the year's table.
+                ' message; the first failure skips the rest and rolls back those already done.
+                ' sYearTag picks the year's table.
+                Dim tranScope As New Transactions.TransactionScope()
                 mQuery = "Update ictran" & sYearTag & " set "
                 mQuery = mQuery & "iscancel=1 "
                 ' Quotes are doubled to stay inside the SQL string literal; brancode goes in as a
@@ -172,7 +174,7 @@ Partial Public Class POUpdtPUR
                     mQuery = "Update glmast" & sYearTag & " set "
                     mQuery = mQuery & "iscancel=1,"
                     mQuery = mQuery & "cancuser='" & Replace(sUserId, "'", "''") & "',"
-                    mQuery = mQuery & "cancdate='" & Format(Now, "yyyy/MM/dd hh:mm") & "' "
+                    mQuery = mQuery & "cancdate='" & Format(Now, "yyyy/MM/dd HH:mm") & "' "
                     mQuery = mQuery & "Where vochtype='" & Replace(vochtype.Text, "'", "''") & "' and vochno='" & Replace(vochno.Text, "'", "''") & "' and brancode=" & Val(brancode.Text) & " "
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 End If
@@ -189,8 +191,9 @@ Partial Public Class POUpdtPUR
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 End If
 
-                ' Runs whether or not an update failed, and its result never reaches mErrMessage.
-                RemoveGLLink(brancode.Text, vochtype.Text, vochno.Text)
+                If Len(Trim(mErrMessage)) <= 0 Then mErrMessage = RemoveGLLink(brancode.Text, vochtype.Text, vochno.Text)
+                If Len(Trim(mErrMessage)) <= 0 Then tranScope.Complete()
+                tranScope.Dispose()
 
                 If Len(Trim(mErrMessage)) > 0 Then
                     misErrors = misErrors + 1

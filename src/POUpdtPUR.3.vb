@@ -70,13 +70,13 @@ Partial Public Class POUpdtPUR
         End If
         mQuery = "brancode=" & Val(brancode.Text) & " and  vochtype='" & EscSqlText(Trim(vochtype.Text)) & "' "
         mQuery = mQuery & "and vochno='" & EscSqlText(Trim(vochno.Text)) & "' "
-        If check_tranexist(dsnCompType, dsnCompStr, "glmast", mQuery) = True Then
+        If check_tranexist(dsnCompType, dsnCompStr, "glmast" & sYearTag, mQuery) = True Then
         Else
-            mQuery = "Insert Into glmast(brancode,vochtype,vochno,"
+            mQuery = "Insert Into glmast" & sYearTag & "(brancode,vochtype,vochno,"
             mQuery = mQuery & "iscancel,cancuser,cancdate,entruser,entrdate,docstatus) "
             mQuery = mQuery & "Values(" & Val(brancode.Text) & ",'" & EscSqlText(vochtype.Text) & "',"
             mQuery = mQuery & "'" & EscSqlText(Trim(vochno.Text)) & "',"
-            mQuery = mQuery & "0,'','','" & sUserId & "','" & Format(Now, "yyyyMMdd hh:mm") & "','OPEN'"
+            mQuery = mQuery & "0,'','','" & sUserId & "','" & Format(Now, "yyyyMMdd HH:mm") & "','OPEN'"
             mQuery = mQuery & ")"
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
             If Len(Trim(mErrMessage)) <= 0 Then
@@ -107,7 +107,7 @@ Partial Public Class POUpdtPUR
             mQuery = mQuery & "remarks='" & Trim(Replace(remarks.Text, "'", "")) & "',"
             mQuery = mQuery & "iscancel=0,cancuser='',cancdate=null,"
             mQuery = mQuery & "updtuser='" & sUserId & "',"
-            mQuery = mQuery & "updtdate='" & Format(Now, "yyyy/MM/dd hh:mm") & "' where "
+            mQuery = mQuery & "updtdate='" & Format(Now, "yyyy/MM/dd HH:mm") & "' where "
             mQuery = mQuery & "brancode=" & Val(brancode.Text) & " and vochtype='" & EscSqlText(vochtype.Text) & "' and vochno='" & EscSqlText(vochno.Text) & "' "
             mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
             If Len(Trim(mErrMessage)) > 0 Then

@@ -206,11 +206,13 @@ Partial Public Class POUpdtPUR
         With rpt
             .CrystalReportViewer1.ReportSource = POPrntObj
             ' A destout of 1 previews the report. Any other value sends it straight to the printer
-            ' without showing the viewer.
+            ' without showing the viewer, and then releases the viewer and the report.
             If destout = 1 Then
                 .Show()
             Else
                 .CrystalReportViewer1.PrintReport()
+                .Dispose()
+                POPrntObj.Dispose()
             End If
         End With
     End Sub
@@ -363,6 +365,9 @@ Partial Public Class POUpdtPUR
             strData.Append(dtTable.Rows(i)("itemdesc"))
             ' Description and brand are appended with no separator between them.
             strData.Append(dtTable.Rows(i)("itembrand"))
+            strData.Append("</td>")
+
+            strData.Append("<td align='center' valign='top' style='border: solid 1px blue;'>")
             strData.Append("</td>")
 
             strData.Append("<td align='right' valign='top' style='border: solid 1px blue;'>")

@@ -54,7 +54,20 @@ Public Class SaveCancelTests
         Frm.cmdDel.PerformClick()
         Assert.Equal({"Are You Sure, Cancel this document ?", "Are You Sure, Cancel this document ?", "Document Cancelled Seccessfully!"}, Seen)
         Assert.Equal("2/1/1/2/1/0", Value("select concat((select sum(iscancel) from ictran where vochtype='PUR'),'/',(select sum(iscancel) from glmast where vochtype='PUR'),'/',(select count(*) from glmast where cancuser='tester' and cancdate like '____/__/__ __:__'),'/',(select sum(iscancel) from icbatchmast),'/',(select sum(iscancel) from icbatchtran),'/',(select count(*) from gltran))"))
+        Assert.InRange(Date.ParseExact(Value("select cancdate from glmast where vochtype='PUR'"), "yyyy/MM/dd HH:mm", Nothing), Now.AddMinutes(-2), Now)
         Assert.Equal("", Frm.vochno.Text)
         Assert.Equal(0, Frm.DataGridView1.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CancelChangesNothingWhenAnUpdateFails()
+        OpenForm("PUR", "MS2600001")
+        Sql("rename table icbatchtran to icbatchtran_gone")
+        Answers.Enqueue(DialogResult.Yes)
+        Frm.cmdDel.PerformClick()
+        Sql("rename table icbatchtran_gone to icbatchtran")
+        Assert.StartsWith("Cancellation Failed", Seen.Last())
+        Assert.Equal("0/0/0/2", Value("select concat((select sum(iscancel) from ictran),'/',(select sum(iscancel) from glmast),'/',(select sum(iscancel) from icbatchmast),'/',(select count(*) from gltran where iscancel=0))"))
+        Assert.Equal("MS2600001", Frm.vochno.Text)
     End Sub
 End Class

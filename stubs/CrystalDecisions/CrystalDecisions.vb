@@ -7,6 +7,7 @@ Imports System.Text
 
 Namespace CrystalReports.Engine
     Public Class ReportDocument
+        Inherits System.ComponentModel.Component
         ' Names shown beside the parameter values, by position.
         Protected ParameterNames As String() = {}
         Private mRows As DataTable
