@@ -44,7 +44,6 @@ Partial Public Class POUpdtPUR
 
     Private Sub BDel1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BDel1.Click
         If DataGridView1.CurrentRow Is Nothing Then Exit Sub
-        If DataGridView1.CurrentRow.IsNewRow Then Exit Sub
         DataGridView1.Rows.Remove(DataGridView1.CurrentRow)
         RefrTotal()
     End Sub
