@@ -91,7 +91,7 @@ Partial Public Class POUpdtPUR
         End If
         If Len(Trim(mErrMessage)) <= 0 Then
             mQuery = "Update glmast" & sYearTag & " Set "
-            mQuery = mQuery & "vochdate='" & Format(vochdate.Value, "yyyy/MM/dd").ToString & "',"
+            mQuery = mQuery & "vochdate='" & Format(vochdate.Value, "yyyy/MM/dd") & "',"
             mQuery = mQuery & "locacode=" & Val(locacode.Text) & ","
             mQuery = mQuery & "locadesc='" & EscSqlText(Trim(locadesc.Text)) & "',"
             mQuery = mQuery & "locaprefix='" & EscSqlText(locaprefix.Text) & "',"
@@ -172,7 +172,7 @@ Partial Public Class POUpdtPUR
                 sSql = sSql & "iscancel) "
                 sSql = sSql & "Values(" & Val(brancode.Text) & ",'" & EscSqlText(vochtype.Text) & "','" & EscSqlText(vochno.Text) & "',"
                 sSql = sSql & mtranno & ","
-                sSql = sSql & "'" & Format(vochdate.Value, "yyyy/MM/dd").ToString & "',"
+                sSql = sSql & "'" & Format(vochdate.Value, "yyyy/MM/dd") & "',"
                 sSql = sSql & "" & Val(locacode.Text) & ","
                 If IsDBNull(DataGridView1.Rows(mRow).Cells("itemcode").Value) Then
                     sSql = sSql & "0,"

@@ -48,44 +48,44 @@ Partial Public Class POUpdtPUR
 
         Select Case kyPrA
             Case Keys.Enter
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "NumericUpDown".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "NumericUpDown".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
                 End If
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "TextBox".ToUpper Then
-                    SendKeys.Send("{tab}")
-                    Return True
-
-                End If
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "RadioButton".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "TextBox".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
 
                 End If
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "DateTimePicker".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "RadioButton".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
 
                 End If
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "ComboBox".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "DateTimePicker".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
 
                 End If
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "Checkbox".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "ComboBox".ToUpper Then
+                    SendKeys.Send("{tab}")
+                    Return True
+
+                End If
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "Checkbox".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
 
                 End If
 
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "TabControl".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "TabControl".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
 
                 End If
                 ' For a SplitContainer, Enter is neither turned into Tab nor passed to the base,
                 ' and the function returns False.
-                If Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper = "Splitcontainer".ToUpper Then
+                If Me.ActiveControl.GetType().Name.Trim.ToUpper = "Splitcontainer".ToUpper Then
 
                 Else
                     Return MyBase.ProcessCmdKey(msg, keyData)
@@ -127,7 +127,7 @@ Partial Public Class POUpdtPUR
         AlowPrnt = Mid(sAccess, 4, 1) = "1"
         ActiInit = vbEmpty : CurRec = vbEmpty : AddMode = vbEmpty
         vochtype.Text = sFormpara
-        mCurrDate = CDate(Format(DateTime.Now, sDTDefaultFMT).ToString())
+        mCurrDate = CDate(Format(DateTime.Now, sDTDefaultFMT))
         KeyPreview = True
         cmdSwBranch.Visible = snoofbranches > 1
         brancode.Text = sBranCode
@@ -251,7 +251,7 @@ Partial Public Class POUpdtPUR
             If CurRec <= 0 Then
                 If AddMode = vbNull Then
                     vochno.Text = "**NEW**"
-                    vochdate.Value = CDate(Format(mCurrDate, sDTDefaultFMT).ToString())
+                    vochdate.Value = CDate(Format(mCurrDate, sDTDefaultFMT))
                 End If
 
             Else
@@ -273,7 +273,7 @@ Partial Public Class POUpdtPUR
                         If IsDBNull(dbMst.Rows(0)("vochdate")) Then
 
                         Else
-                            vochdate.Value = CDate(Format(dbMst.Rows(0)("vochdate"), sDTDefaultFMT).ToString())
+                            vochdate.Value = CDate(Format(dbMst.Rows(0)("vochdate"), sDTDefaultFMT))
                         End If
 
                         If IsDBNull(dbMst.Rows(0)("corrcode")) Then
