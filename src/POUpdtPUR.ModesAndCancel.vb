@@ -144,10 +144,8 @@ Partial Public Class POUpdtPUR
     End Sub
     Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDel.Click
         TabControl1.SelectedTab = TabPage1
-        Dim mDate As Date
         Dim cmbAns
         If AddMode = vbEmpty Then
-            mDate = vochdate.Value
             ' After a failed cancellation misErrors stays above zero, so this returns without
             ' asking until something resets it.
             If misErrors > 0 Then Exit Sub

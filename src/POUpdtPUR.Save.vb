@@ -61,10 +61,6 @@ Partial Public Class POUpdtPUR
         txtMessage.Text = ""
         misErrors = 0
         mErrMessage = ""
-        Dim tempDate As String = Format(vochdate.Value, "yyyyMMdd")
-        txtMessage.Text = ""
-        misErrors = 0
-        mErrMessage = ""
         If Len(Trim(vochno.Text)) <= 0 Or vochno.Text = "**NEW**" Then
             vochno.Text = ChckOEVno(Val(brancode.Text), vochtype.Text, Format(vochdate.Value, "yy"), Trim(locaprefix.Text))
         End If
@@ -156,8 +152,7 @@ Partial Public Class POUpdtPUR
                 Else
                     mtranno = Val(DataGridView1.Rows(mRow).Cells("tranno").Value)
                 End If
-                Dim mbatchID As String = ""
-                mbatchID = Trim(Str(cItemCode)) & "_" & Trim(brancode.Text) & "_" & Trim(locacode.Text) & "_"
+                Dim mbatchID As String = Trim(Str(cItemCode)) & "_" & Trim(brancode.Text) & "_" & Trim(locacode.Text) & "_"
                 mbatchID = mbatchID & Format(Now, "yyyyMMddhhmmss") & "_"
                 mbatchID = mbatchID & Trim(vochtype.Text) & Trim(vochno.Text) & "_"
                 mbatchID = mbatchID & Trim(Str(mtranno))

@@ -44,12 +44,9 @@ Partial Public Class POUpdtPUR
         ' When the percentage is 0, invdisca is not recalculated and keeps whatever it already
         ' holds, so a typed amount survives.
         If Val(invdiscp.Text) <> 0 Then
-            Dim dblNetamnt As Double = Val(gnetamnt.Text)
-            Dim dblNetdisc As Double = 0.0
             ' The percentage applies to the gross and is rounded to whole units. For example, 5%
             ' of 1120 = 56. Math.Round rounds half to even, so 56.5 becomes 56.
-            dblNetdisc = Math.Round(dblNetamnt * calcDiv(Val(invdiscp.Text), 100.0), 0)
-            invdisca.Text = dblNetdisc
+            invdisca.Text = Math.Round(Val(gnetamnt.Text) * calcDiv(Val(invdiscp.Text), 100.0), 0)
         End If
 
         ' Continuing the example, 1120 - 56 = 1064, and with 200 freight in cartamnt the final net
@@ -62,7 +59,7 @@ Partial Public Class POUpdtPUR
     End Sub
 
     Private Sub ShowStock()
-        Dim adsStock As DataTable, mrow As Integer
+        Dim adsStock As DataTable
         ' Stock is qty times the debit/credit sign, summed per branch and store. A null qty or
         ' sign counts as 0.
         mQuery = "select a.brancode,a.locacode,b.LocaDesc as StoreName,sum(isnull(a.qty,0)*isnull(a.drcrsign,0)) as Stock "
@@ -121,7 +118,6 @@ Partial Public Class POUpdtPUR
         ' The branch cannot change while an add is in progress.
         If AddMode > 0 Then Exit Sub
 
-        mHelpStr = ""
         mHelpStr = HelpShow("brancode", Me.Name, brancode.Text, "brancode", sBranCode, "")
         ' A blank selection leaves the branch as it is and does not reload.
         If Len(Trim(mHelpStr)) > 0 Then
@@ -179,7 +175,6 @@ Partial Public Class POUpdtPUR
         ' Ordering by tranno keeps the printed lines in entry order.
         mQuery = mQuery & "order by b.tranno"
 
-        dtTable = New DataTable("RptTable")
         dtTable = getdata(dsnCompType, dsnCompStr, mQuery)
 
         ' The cursor is reset before this exit, because the busy cursor was set above.
@@ -189,13 +184,11 @@ Partial Public Class POUpdtPUR
             Exit Sub
         End If
 
-        Dim sCompName As String = Trim(scompnameprint)
-
         Dim POPrntObj As New POPrntPUR
         POPrntObj.SetDataSource(dtTable)
         ' Parameters are set by position, so this order must match the parameter order in
         ' POPrntPUR.
-        POPrntObj.SetParameterValue(0, sCompName)
+        POPrntObj.SetParameterValue(0, Trim(scompnameprint))
         ' The invoice discount comes from the screen fields, not from the b.invdiscp and
         ' b.invdisca columns in the data.
         POPrntObj.SetParameterValue(1, Val(invdiscp.Text))
@@ -218,10 +211,7 @@ Partial Public Class POUpdtPUR
     End Sub
 
     Private Function ConvertToHtmlFile_with_Images() As String
-        Dim reportData As String = ""
         Dim strData As New System.Text.StringBuilder()
-        Dim vOrder As String
-        Dim vOrderdesc As String
 
         strData.Append("<html xmlns='http://www.w3.org/1999/xhtml'>")
         strData.Append("<head>")
@@ -285,12 +275,6 @@ Partial Public Class POUpdtPUR
 
         strData.Append("<table width='100%' align='center' border='1px' cellpadding='5' cellspacing='0' ")
         strData.Append("style='border: solid 1px Silver; font-size: x-small;'>")
-        vOrder = ""
-        vOrder = "TRANNO,ITEMCODE,ITEMDESC,ITEMBRAND,qtydsp"
-        vOrder = UCase(vOrder)
-        vOrderdesc = ""
-        vOrderdesc = "TRANNO,qtydsp"
-        vOrderdesc = UCase(vOrderdesc)
         strData.Append("<tr align='center' valign='top'>")
 
         strData.Append("<td align='center' valign='top' style='border: solid 1px blue;'>")
@@ -382,7 +366,6 @@ Partial Public Class POUpdtPUR
             strData.Append(dtTable.Rows(i)("discpct"))
             strData.Append("</td>")
 
-            dblUnitPrice = 0.0
             ' A null or zero discount shows the rate unchanged as the net price.
             If IsDBNull(dtTable.Rows(i)("discpct")) Then
                 dblUnitPrice = Val(dtTable.Rows(i)("rate"))
@@ -535,10 +518,7 @@ Partial Public Class POUpdtPUR
         strData.Append("</body>")
         strData.Append("</html>")
 
-
-        reportData = strData.ToString()
-
-        Return reportData
+        Return strData.ToString()
     End Function
 
 
@@ -593,8 +573,7 @@ Partial Public Class POUpdtPUR
             .ShowDialog()
         End With
         If sHelpSele = True Then
-            Dim mHelpStr As String = ""
-            mHelpStr = sHelpText
+            Dim mHelpStr As String = sHelpText
             ' A blank selection exits without changing the voucher or the mode.
             If Len(Trim(mHelpStr)) = 0 Then Exit Sub
             vochno.Text = mHelpStr

@@ -152,9 +152,7 @@ Partial Public Class POUpdtPUR
     End Sub
     Private Sub BindLocations()
 
-        Dim dt As New DataTable()
-
-        dt = GetLocations()
+        Dim dt As DataTable = GetLocations()
         locadesc.DisplayMember = "locadesc"
         locadesc.ValueMember = "locacode"
         locadesc.DataSource = dt.DefaultView
