@@ -95,7 +95,7 @@ Partial Public Class POUpdtPUR
 
     Private Sub DataGridView1_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
 
-        Dim LocaTb, cbTr As DataTable
+        Dim LocaTb, ItemTb As DataTable
         Dim cPrice As Double
         If AddMode < 1 Then Exit Sub
         With DataGridView1
@@ -156,50 +156,50 @@ Partial Public Class POUpdtPUR
                 ' Items are looked up without a branch filter, while locations above are
                 ' restricted to brancode.
                 mQuery = mQuery & "and itemcode=" & Val(DataGridView1.CurrentRow.Cells("itemcode").Value) & " "
-                cbTr = getdata(dsnCompType, dsnCompStr, mQuery)
+                ItemTb = getdata(dsnCompType, dsnCompStr, mQuery)
                 mErrMessage = " "
-                If cbTr.Rows.Count <= 0 Then
+                If ItemTb.Rows.Count <= 0 Then
                     If Len(Trim(DataGridView1.CurrentRow.Cells("itemcode").Value)) > 0 Then
                         mErrMessage = "Invalid Code, please enter a valid one!"
                         .CurrentCell.Selected = True
                         Beep()
                     End If
                 Else
-                    If IsDBNull(cbTr.Rows(0).Item("itemcode")) = True Then
+                    If IsDBNull(ItemTb.Rows(0).Item("itemcode")) = True Then
                         If Len(Trim(DataGridView1.CurrentRow.Cells("itemcode").Value)) > 0 And e.RowIndex <> .Rows.Count - 1 Then
                             mErrMessage = "Invalid Code, please enter a valid one!"
                             .CurrentCell.Selected = True
                             Beep()
                         End If
                     Else
-                        If IsDBNull(cbTr.Rows(0).Item("itemdesc")) = False Then
-                            itemdesc.Text = Trim(cbTr.Rows(0).Item("itemdesc"))
-                            DataGridView1.CurrentRow.Cells("itemdesc").Value = Trim(cbTr.Rows(0).Item("itemdesc"))
+                        If IsDBNull(ItemTb.Rows(0).Item("itemdesc")) = False Then
+                            itemdesc.Text = Trim(ItemTb.Rows(0).Item("itemdesc"))
+                            DataGridView1.CurrentRow.Cells("itemdesc").Value = Trim(ItemTb.Rows(0).Item("itemdesc"))
                         End If
 
-                        If IsDBNull(cbTr.Rows(0).Item("packsize")) = False Then
-                            packsize.Text = Val(cbTr.Rows(0).Item("packsize"))
-                            DataGridView1.CurrentRow.Cells("packsize").Value = Val(cbTr.Rows(0).Item("packsize"))
+                        If IsDBNull(ItemTb.Rows(0).Item("packsize")) = False Then
+                            packsize.Text = Val(ItemTb.Rows(0).Item("packsize"))
+                            DataGridView1.CurrentRow.Cells("packsize").Value = Val(ItemTb.Rows(0).Item("packsize"))
                         End If
 
-                        If IsDBNull(cbTr.Rows(0).Item("pkngunit")) = False Then
-                            pkngunit.Text = Trim(cbTr.Rows(0).Item("pkngunit"))
-                            DataGridView1.CurrentRow.Cells("pkngunit").Value = Trim(cbTr.Rows(0).Item("pkngunit"))
+                        If IsDBNull(ItemTb.Rows(0).Item("pkngunit")) = False Then
+                            pkngunit.Text = Trim(ItemTb.Rows(0).Item("pkngunit"))
+                            DataGridView1.CurrentRow.Cells("pkngunit").Value = Trim(ItemTb.Rows(0).Item("pkngunit"))
                         End If
 
-                        If IsDBNull(cbTr.Rows(0).Item("measunit")) = False Then
-                            measunit.Text = Trim(cbTr.Rows(0).Item("measunit"))
-                            DataGridView1.CurrentRow.Cells("measunit").Value = Trim(cbTr.Rows(0).Item("measunit"))
+                        If IsDBNull(ItemTb.Rows(0).Item("measunit")) = False Then
+                            measunit.Text = Trim(ItemTb.Rows(0).Item("measunit"))
+                            DataGridView1.CurrentRow.Cells("measunit").Value = Trim(ItemTb.Rows(0).Item("measunit"))
                         End If
-                        If IsDBNull(cbTr.Rows(0).Item("staxpct")) = False Then
+                        If IsDBNull(ItemTb.Rows(0).Item("staxpct")) = False Then
                             ' A null staxpct on the item leaves the row's previous tax percent in
                             ' place. A null itemdesc, packsize, pkngunit or measunit does the same
                             ' for that cell.
-                            DataGridView1.CurrentRow.Cells("staxpct").Value = Val(cbTr.Rows(0).Item("staxpct"))
+                            DataGridView1.CurrentRow.Cells("staxpct").Value = Val(ItemTb.Rows(0).Item("staxpct"))
                         End If
                         cPrice = 0
-                        If IsDBNull(cbTr.Rows(0).Item("purcprice")) = False Then
-                            cPrice = Val(cbTr.Rows(0).Item("purcprice"))
+                        If IsDBNull(ItemTb.Rows(0).Item("purcprice")) = False Then
+                            cPrice = Val(ItemTb.Rows(0).Item("purcprice"))
                         End If
                         ' Quantity is in base units: cartons times pack size plus loose pieces.
                         ' For example, qtyc 3, packsize 12 and qtyp 5 give qty 41. The amount,

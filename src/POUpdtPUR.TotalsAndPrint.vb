@@ -551,7 +551,7 @@ Partial Public Class POUpdtPUR
         ' For VariantType, Nothing is 0, so this test means no add is in progress. An add that is
         ' already running keeps its mode and number.
         If AddMode = Nothing Then
-            AddMode = 1
+            AddMode = vbNull
             ' The "**NEW**" marker replaces the voucher number. This method does not touch the
             ' loaded lines.
             vochno.Text = "**NEW**"

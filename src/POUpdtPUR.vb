@@ -40,13 +40,13 @@ Partial Public Class POUpdtPUR
     ''' derived class with another name goes to the base handler.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
-        Dim kyPrA As Keys
+        Dim keyCode As Keys
         ProcessCmdKey = False
         ' WParam holds the key code without modifier flags, so Shift+Enter and Ctrl+Enter are also
         ' treated as Enter here.
-        kyPrA = msg.WParam.ToInt32
+        keyCode = msg.WParam.ToInt32
 
-        Select Case kyPrA
+        Select Case keyCode
             Case Keys.Enter
                 If Me.ActiveControl.GetType().Name.Trim.ToUpper = "NumericUpDown".ToUpper Then
                     SendKeys.Send("{tab}")
@@ -100,14 +100,14 @@ Partial Public Class POUpdtPUR
         Return ProcessCmdKey
     End Function
     ' *************************************************************************
-    '   Procedure Name  : OEUpdtSLS_Load
+    '   Procedure Name  : POUpdtPUR_Load
     '
-    '   Purpose         : To Execute frm oeupdtsls_Load
+    '   Purpose         : To Execute frm POUpdtPUR_Load
     '
     '   Parameter       : sender 
     '                   : e 
     ' *************************************************************************
-    Private Sub OEUpdtSLS_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub POUpdtPUR_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim sExecutable As String
         Dim sAppLastWrite As String = ""
         sExecutable = Me.GetType().Assembly.GetName().Name
